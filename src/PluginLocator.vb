@@ -1,0 +1,48 @@
+Option Strict On
+Imports System.IO
+Imports System.Reflection
+
+Namespace belmeNia.PluginManager
+    <Serializable()> _
+    Public Class PluginLocator
+        Sub New()
+            'Do Nothing
+        End Sub
+
+        Public Function FindPlugins(ByVal path As String) As PluginCollection
+            ' A missing folder gives Nothing, not an empty collection, so callers must check.
+            If Directory.Exists(path) = False Then
+                Return Nothing
+            Else
+                Dim pluginCollection As New PluginCollection()
+                Dim filePath() As String = Directory.GetFiles(path, "*.*")
+
+                For Each pluginPath As String In filePath
+                    Try
+                        Dim pluginAssembly As Assembly = Assembly.LoadFrom(pluginPath)
+
+                        ' Any exception in a file skips its remaining types, but plugins already
+                        ' added from that file stay.
+                        For Each t As Type In pluginAssembly.GetTypes()
+                            For Each i As Type In t.GetInterfaces()
+                                If GetType(belmeNia.PluginManager.IPlugin) Is i Then
+                                    Dim obj As belmeNia.PluginManager.IPlugin = CType(Activator.CreateInstance(t), belmeNia.PluginManager.IPlugin)
+                                    ' Only plugins whose OnLoad returns True are kept and get
+                                    ' their state changes relayed.
+                                    If obj.OnLoad() = True Then
+                                        AddHandler obj.StateChanged, AddressOf pluginCollection.StateChanged
+                                        pluginCollection.Add(obj)
+                                    End If
+                                End If
+                            Next
+                        Next
+
+                    Catch ex As Exception
+                    End Try
+                Next
+
+                Return pluginCollection
+            End If
+        End Function
+    End Class
+End Namespace
