@@ -21,18 +21,22 @@ Namespace belmeNia.PluginManager
                     Try
                         Dim pluginAssembly As Assembly = Assembly.LoadFrom(pluginPath)
 
-                        ' Any exception in a file skips its remaining types, but plugins already
-                        ' added from that file stay.
+                        ' A file that is not an assembly, or whose types can't be loaded, is skipped.
                         For Each t As Type In pluginAssembly.GetTypes()
                             For Each i As Type In t.GetInterfaces()
-                                If GetType(belmeNia.PluginManager.IPlugin) Is i Then
-                                    Dim obj As belmeNia.PluginManager.IPlugin = CType(Activator.CreateInstance(t), belmeNia.PluginManager.IPlugin)
-                                    ' Only plugins whose OnLoad returns True are kept and get
-                                    ' their state changes relayed.
-                                    If obj.OnLoad() = True Then
-                                        AddHandler obj.StateChanged, AddressOf pluginCollection.StateChanged
-                                        pluginCollection.Add(obj)
-                                    End If
+                                If GetType(belmeNia.PluginManager.IPlugin) Is i AndAlso Not t.IsAbstract Then
+                                    ' A plugin whose constructor or OnLoad throws is kept out, like
+                                    ' one whose OnLoad returns False; the file's other plugins load.
+                                    Try
+                                        Dim obj As belmeNia.PluginManager.IPlugin = CType(Activator.CreateInstance(t), belmeNia.PluginManager.IPlugin)
+                                        ' Only plugins whose OnLoad returns True are kept and get
+                                        ' their state changes relayed.
+                                        If obj.OnLoad() = True Then
+                                            AddHandler obj.StateChanged, AddressOf pluginCollection.StateChanged
+                                            pluginCollection.Add(obj)
+                                        End If
+                                    Catch ex As Exception
+                                    End Try
                                 End If
                             Next
                         Next

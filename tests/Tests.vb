@@ -15,6 +15,27 @@ Public Class RefusedPlugin
     End Function
 End Class
 
+''' <summary>
+''' FindPlugins must pass over AbstractPlugin and ThrowingPlugin and still keep KeptPlugin, which
+''' comes after them in this DLL.
+''' </summary>
+Public MustInherit Class AbstractPlugin
+    Inherits SamplePlugin
+End Class
+
+Public Class ThrowingPlugin
+    Inherits SamplePlugin
+    Implements IPlugin
+
+    Public Shadows Function OnLoad() As Boolean Implements IPlugin.OnLoad
+        Throw New InvalidOperationException()
+    End Function
+End Class
+
+Public Class KeptPlugin
+    Inherits AbstractPlugin
+End Class
+
 Public Class PluginManagerTests
     ''' <summary>
     ''' Finds the plugins in a new temporary folder that holds copies of the example's DLL and of
@@ -32,8 +53,7 @@ Public Class PluginManagerTests
     <Fact>
     Public Sub FindPluginsKeepsThoseWhoseOnLoadReturnsTrue()
         Dim plugins As PluginCollection = FoundPlugins()
-        Assert.Equal(1, plugins.Count)
-        Assert.IsType(Of SamplePlugin)(plugins.Item(0))
+        Assert.Equal({"KeptPlugin", "SamplePlugin"}, plugins.Cast(Of IPlugin)().Select(Function(p) p.GetType().Name).Order())
         Assert.Null(New PluginLocator().FindPlugins(Path.Combine(Path.GetTempPath(), "no-such-folder")))
     End Sub
 
