@@ -15,9 +15,8 @@ Namespace belmeNia.PluginManager
                 Return Nothing
             Else
                 Dim pluginCollection As New PluginCollection()
-                Dim filePath() As String = Directory.GetFiles(path, "*.*")
 
-                For Each pluginPath As String In filePath
+                For Each pluginPath As String In Directory.GetFiles(path, "*.*")
                     Try
                         Dim pluginAssembly As Assembly = Assembly.LoadFrom(pluginPath)
 
